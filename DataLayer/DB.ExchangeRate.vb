@@ -27,19 +27,13 @@ Namespace DB.ExchangeRate.DAT.DAL
                                      Optional ByVal parTrans As SqlTransaction = Nothing)
             Dim arrNames As String() = {"acmYear", "acmTrlNo", "acpTrlNo", "aceNo", "aceCurCode", "aceCurName", "aceRate", "aceLocalMoney", "aceMoney", "aceMemo"}
             Dim arrValues As Object() = {parAcmYear, parAcmTrlNo, parAcpTrlNo, parAceNo, parAceCurCode, parAceCurName, parAceRate, parAceLocalMoney, parAceMoney, parAceMemo}
-            DBTable.Run(parCmd, parTrans, Function(cmd)
-                                              objTable.Write(cmd, EnumClass.SqlDMLType.Insert, arrNames, arrValues)
-                                              Return 0
-                                          End Function)
+            DBTable.Run(parCmd, parTrans, Function(cmd) objTable.Write(cmd, EnumClass.SqlDMLType.Insert, arrNames, arrValues))
         End Sub
 
         Public Shared Sub DeleteData(ByVal parAcmYear As Integer, ByVal parAcmTrlNo As Integer, ByVal parAcpTrlNo As Integer, ByVal parAceNo As Integer,
                                      Optional ByVal parCmd As SqlCommand = Nothing, Optional ByVal parCn As SqlConnection = Nothing,
                                      Optional ByVal parTrans As SqlTransaction = Nothing)
-            Dim lstParams As New List(Of SqlParameter) From {DBTable.Param("@acmYear", parAcmYear), DBTable.Param("@acmTrlNo", parAcmTrlNo),
-                                                             DBTable.Param("@acpTrlNo", parAcpTrlNo), DBTable.Param("@aceNo", parAceNo)}
-            Dim sql As String = "Delete From actPayTrlExchangeRate Where acmYear=@acmYear And acmTrlNo=@acmTrlNo And acpTrlNo=@acpTrlNo And aceNo=@aceNo"
-            DBTable.Run(parCmd, parTrans, Function(cmd) DBTable.Execute(cmd, sql, lstParams))
+            DBTable.Run(parCmd, parTrans, Function(cmd) objTable.Delete(cmd, parAcmYear, parAcmTrlNo, parAcpTrlNo, parAceNo))
         End Sub
     End Class
 

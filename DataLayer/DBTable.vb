@@ -88,16 +88,24 @@ Friend Class DBTable
     End Function
 
     '新增一列，或依鍵值更新
-    Public Sub Write(ByVal parCmd As SqlCommand, ByVal parDMLType As EnumClass.SqlDMLType, ByVal parNames As String(), ByVal parValues As Object())
+    Public Function Write(ByVal parCmd As SqlCommand, ByVal parDMLType As EnumClass.SqlDMLType, ByVal parNames As String(), ByVal parValues As Object()) As Integer
         Dim sql As String
         If parDMLType = EnumClass.SqlDMLType.Insert Then
             sql = "Insert Into " & strName & " (" & String.Join(",", parNames) & ") Values (@" & String.Join(",@", parNames) & ")"
         Else
-            sql = "Update " & strName & " Set " & String.Join(",", parNames.Except(arrKeys, StringComparer.OrdinalIgnoreCase).Select(Function(n) n & "=@" & n)) &
-                  " Where " & String.Join(" And ", arrKeys.Select(Function(n) n & "=@" & n))
+            sql = "Update " & strName & " Set " & String.Join(",", parNames.Except(arrKeys, StringComparer.OrdinalIgnoreCase).Select(Function(n) n & "=@" & n)) & KeyWhere()
         End If
-        Execute(parCmd, sql, parNames.Select(Function(n, i) Param("@" & n, parValues(i))).ToList())
-    End Sub
+        Return Execute(parCmd, sql, parNames.Select(Function(n, i) Param("@" & n, parValues(i))).ToList())
+    End Function
+
+    '依鍵值刪除
+    Public Function Delete(ByVal parCmd As SqlCommand, ByVal ParamArray parKeyValues As Object()) As Integer
+        Return Execute(parCmd, "Delete From " & strName & KeyWhere(), arrKeys.Select(Function(n, i) Param("@" & n, parKeyValues(i))).ToList())
+    End Function
+
+    Private Function KeyWhere() As String
+        Return " Where " & String.Join(" And ", arrKeys.Select(Function(n) n & "=@" & n))
+    End Function
 
     Public Sub AutoUpdate(ByVal parDT As DataTable, ByVal parDMLType As EnumClass.SqlDMLType, ByVal parCmd As SqlCommand, ByVal parTrans As SqlTransaction)
         Dim arrNames As String() = parDT.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray()

@@ -50,6 +50,7 @@ Partial Public Class _Default
         UCActPayTrlDtl1.acpPayNoPrv = UCActPayTrl1.acpPayNoPrv
         UCActPayTrlDtl1.strCtrlAcmKidNum = UCActPayTrl1.strCtrlAcmKidNum
         UCActPayTrlDtl1.AcpTrlNo = UCActPayTrl1.AcpTrlNo
+        '將 view state 中的動作交給兩個控制項
         PageAction = PageAction
     End Sub
 
