@@ -63,7 +63,12 @@ Friend Class DBTable
         For i As Integer = 0 To 4
             parParams.Add(Param("@" & arrNames(i), arrValues(i)))
         Next
-        Return " Where " & String.Join(" And ", arrNames.Select(Function(n) parPrefix & n & "=@" & n))
+        Return WhereEqual(parPrefix, arrNames)
+    End Function
+
+    '各欄位等於同名參數的條件
+    Private Shared Function WhereEqual(ByVal parPrefix As String, ByVal parNames As IEnumerable(Of String)) As String
+        Return " Where " & String.Join(" And ", parNames.Select(Function(n) parPrefix & n & "=@" & n))
     End Function
 
     Public Function GetEmptyDT() As DataTable
@@ -104,7 +109,7 @@ Friend Class DBTable
     End Function
 
     Private Function KeyWhere() As String
-        Return " Where " & String.Join(" And ", arrKeys.Select(Function(n) n & "=@" & n))
+        Return WhereEqual("", arrKeys)
     End Function
 
     Public Sub AutoUpdate(ByVal parDT As DataTable, ByVal parDMLType As EnumClass.SqlDMLType, ByVal parCmd As SqlCommand, ByVal parTrans As SqlTransaction)

@@ -13,6 +13,8 @@ Namespace ToolsFun
     End Class
 
     Public Class relActTrlDataFun
+        Private Shared ReadOnly objTable As New DBTable("relActTrlData", "", "acmYear", "acmNo", "acmNo1", "acpPayYear", "acpPayNoPrv")
+
         ''' <summary>
         ''' Keeps the related traffic data's link to the payment: parWrite writes the link and the absence
         ''' number, otherwise the link is set to 0.
@@ -20,14 +22,13 @@ Namespace ToolsFun
         Public Shared Sub UpdateRelActTrlData(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcmNo1 As Integer, ByVal parAcpPayYear As Integer,
                                               ByVal parAcpPayNoPrv As Integer, ByVal parRelPayNo As Integer, ByVal parAbsenceNo As String, ByVal parWrite As Boolean,
                                               Optional ByVal parCn As SqlConnection = Nothing, Optional ByVal parTrans As SqlTransaction = Nothing)
-            Dim lstParams As New List(Of SqlParameter) From {DBTable.Param("@relPayNo", If(parWrite, parRelPayNo, 0)), DBTable.Param("@relAbsenceNo", parAbsenceNo)}
-            Dim strKeys As String = DBTable.PayKeys("", parAcmYear, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNoPrv, lstParams)
+            Dim arrNames As String() = {"acmYear", "acmNo", "acmNo1", "acpPayYear", "acpPayNoPrv", "relPayNo", "relAbsenceNo"}
+            Dim arrValues As Object() = {parAcmYear, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNoPrv, If(parWrite, parRelPayNo, 0), parAbsenceNo}
             DBTable.Run(Nothing, parTrans,
                         Function(cmd)
-                            If Not parWrite Then Return DBTable.Execute(cmd, "Update relActTrlData Set relPayNo=@relPayNo" & strKeys, lstParams)
-                            If DBTable.Execute(cmd, "Update relActTrlData Set relPayNo=@relPayNo, relAbsenceNo=@relAbsenceNo" & strKeys, lstParams) > 0 Then Return 1
-                            Return DBTable.Execute(cmd, "Insert Into relActTrlData (acmYear,acmNo,acmNo1,acpPayYear,acpPayNoPrv,relPayNo,relAbsenceNo)" &
-                                                   " Values (@acmYear,@acmNo,@acmNo1,@acpPayYear,@acpPayNoPrv,@relPayNo,@relAbsenceNo)", lstParams)
+                            If Not parWrite Then Return objTable.Write(cmd, EnumClass.SqlDMLType.Update, arrNames.Take(6).ToArray(), arrValues)
+                            If objTable.Write(cmd, EnumClass.SqlDMLType.Update, arrNames, arrValues) > 0 Then Return 1
+                            Return objTable.Write(cmd, EnumClass.SqlDMLType.Insert, arrNames, arrValues)
                         End Function)
         End Sub
     End Class

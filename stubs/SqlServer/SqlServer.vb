@@ -126,8 +126,7 @@ Module SqlServer
     End Sub
 
     Private Sub BVarChar(ByVal out As BinaryWriter, ByVal text As String)
-        out.Write(CByte(text.Length))
-        out.Write(Encoding.Unicode.GetBytes(text))
+        out.Write(UnicodeBVar(text))
     End Sub
 
     Private Function UnicodeBVar(ByVal text As String) As Byte()
