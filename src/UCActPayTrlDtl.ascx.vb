@@ -173,9 +173,9 @@ Public Class UCActPayTrlDtl
         objParamsCollection.Add(DataModule.actPayTrl.TableDBParameter.acmNo(parAcmNo))
         objParamsCollection.Add(MyDBTools.DBSQLTool.GetSqlParameter("@parAcmNo1", parAcmNo1, SqlDbType.SmallInt))
         objParamsCollection.Add(DataModule.actPayTrl.TableDBParameter.acpPayYear(parAcpPayYear))
-        objParamsCollection.Add(DataModule.actPayTrl.TableDBParameter.acpPayNoPrv(acpPayNoPrv))
+        objParamsCollection.Add(DataModule.actPayTrl.TableDBParameter.acpPayNoPrv(parAcpPayNoPrv))
         'Select SQL Command
-        Return DAL.ActPayDtlTrl.GetSelectDT(SessionManager.Default_Year, , , , , strWhereSTR, , objParamsCollection)
+        Return DAL.ActPayDtlTrl.GetSelectDT(parAcmYear, , , , , strWhereSTR, , objParamsCollection)
     End Function
 
     ''' <summary>
