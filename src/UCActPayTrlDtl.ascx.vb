@@ -239,27 +239,47 @@ Public Class UCActPayTrlDtl
     End Sub
 
     ''' <summary>
-    ''' The grid is collected before the check so the check sees current input. On any failure
-    ''' nothing is written and the messages are thrown; on success the action becomes Complete, so
-    ''' PreRender reloads from the database.
+    ''' The grid is collected before the check so the check sees current input. A failed check
+    ''' writes nothing and throws its messages. Details and exchange rate are written on parTrans,
+    ''' or without it on one transaction of their own that a failure rolls back, showing the error;
+    ''' on success the action becomes Complete, so PreRender reloads from the database.
     ''' </summary>
     Public Sub SaveData(Optional ByVal parTrans As SqlClient.SqlTransaction = Nothing)
         SaveGridData()
         Dim strCheckAllInputData As String = CheckAllInputData(parTrans)
         If strCheckAllInputData = "OK" Then
-            If PageAction = EnumFun.PageAction.Add Then
-                '進行新增動作
-                UpdateAddData(parTrans)
-                UpdateAddExchangeRate(parTrans)
-                BtnSaveStatus()
-                PageAction = EnumFun.PageAction.Complete
-            ElseIf PageAction = EnumFun.PageAction.Edit Then
-                '進行編輯動作
-                UpdateEditData(parTrans)
-                UpdateEditExchangeRate(parTrans)
-                BtnSaveStatus()
-                PageAction = EnumFun.PageAction.Complete
-            End If
+            Dim cmdTmp As SqlClient.SqlCommand = Nothing
+            Dim SQLCn As SqlClient.SqlConnection = Nothing
+            Dim blnOpenCmCn As Boolean = DBSQLTool.CheckConnection(cmdTmp, parTrans, SQLCn)
+            Try
+                If PageAction = EnumFun.PageAction.Add Then
+                    '進行新增動作
+                    UpdateAddData(parTrans)
+                    UpdateAddExchangeRate(parTrans)
+                    BtnSaveStatus()
+                    PageAction = EnumFun.PageAction.Complete
+                ElseIf PageAction = EnumFun.PageAction.Edit Then
+                    '進行編輯動作
+                    UpdateEditData(parTrans)
+                    UpdateEditExchangeRate(parTrans)
+                    BtnSaveStatus()
+                    PageAction = EnumFun.PageAction.Complete
+                End If
+                If blnOpenCmCn Then
+                    parTrans.Commit()
+                End If
+            Catch ex As Exception
+                If blnOpenCmCn Then
+                    parTrans.Rollback()
+                    WebMsgBox.Show(ex.Message)
+                Else
+                    Throw ex
+                End If
+            Finally
+                If blnOpenCmCn Then
+                    DBSQLTool.CloseCn(SQLCn, cmdTmp, parTrans)
+                End If
+            End Try
         Else
             Throw New Exception(strCheckAllInputData)
         End If
