@@ -372,13 +372,11 @@ Partial Public Class UCActPayTrl
 
             '2012-08-14 更新關聯資料 ?'
             If Left(LCase(strCtrlAcmKidNum), 3) = LCase("Trl") Then
-                Dim Cancel As String = ""
-                Cancel = parACPTRLABSENCENO
                 ' This runs on the same connection and transaction as the row write, so both
                 ' commit or roll back together. Add and Edit pass True and delete passes False;
                 ' the other arguments are the same.
                 relActTrlDataFun.UpdateRelActTrlData(intCtrlAcmYear, intCtrlAcmNo, intCtrlAcmNo1, _
-                                                      intCtrlAcpPayYear, intCtrlAcpPayNoPrv, intCtrlAcpPayNoPrv, Cancel, True, parConnection, parTrans)
+                                                      intCtrlAcpPayYear, intCtrlAcpPayNoPrv, intCtrlAcpPayNoPrv, parACPTRLABSENCENO, True, parConnection, parTrans)
             End If
 
             If parUpdateDBControl Then parTrans.Commit()
@@ -419,10 +417,8 @@ Partial Public Class UCActPayTrl
 
             '2012-08-14 當刪除數據的時候將關聯欄位清0
             If Left(LCase(strCtrlAcmKidNum), 3) = LCase("Trl") Then
-                Dim Cancel As String = ""
-                Cancel = parACPTRLABSENCENO
                 relActTrlDataFun.UpdateRelActTrlData(intCtrlAcmYear, intCtrlAcmNo, intCtrlAcmNo1, _
-                                                      intCtrlAcpPayYear, intCtrlAcpPayNoPrv, intCtrlAcpPayNoPrv, Cancel, False, parConnection, parTrans)
+                                                      intCtrlAcpPayYear, intCtrlAcpPayNoPrv, intCtrlAcpPayNoPrv, parACPTRLABSENCENO, False, parConnection, parTrans)
             End If
 
             If parUpdateDBControl Then parTrans.Commit()
@@ -463,10 +459,8 @@ Partial Public Class UCActPayTrl
 
             '2012-08-14 更新關聯資料 ?'
             If Left(LCase(strCtrlAcmKidNum), 3) = LCase("Trl") Then
-                Dim Cancel As String = ""
-                Cancel = parACPTRLABSENCENO
                 relActTrlDataFun.UpdateRelActTrlData(intCtrlAcmYear, intCtrlAcmNo, intCtrlAcmNo1, _
-                                                      intCtrlAcpPayYear, intCtrlAcpPayNoPrv, intCtrlAcpPayNoPrv, Cancel, True, parConnection, parTrans)
+                                                      intCtrlAcpPayYear, intCtrlAcpPayNoPrv, intCtrlAcpPayNoPrv, parACPTRLABSENCENO, True, parConnection, parTrans)
             End If
 
             If parUpdateDBControl Then parTrans.Commit()
