@@ -357,8 +357,8 @@ Partial Public Class UCActPayTrl
         End If
 
         Try
-            Dim dr As DataTable = GetUCDataSource()
-            For Each pdr As DataRow In dr.Rows
+            Dim dt As DataTable = GetUCDataSource()
+            For Each pdr As DataRow In dt.Rows
                 ' The pay keys come from the properties, not the form. acpPayNo gets the new
                 ' number while acpPayNoPrv keeps the old one.
                 pdr("acpPayYear") = acpPayYear
@@ -368,7 +368,7 @@ Partial Public Class UCActPayTrl
                 pdr("acpTrlNo") = AcpTrlNo
             Next
 
-            DAL.ActPayTrl.AutoUpdateDataToDBSrv(dr, EnumClass.SqlDMLType.Insert, parSqlCmd, parConnection, parTrans)
+            DAL.ActPayTrl.AutoUpdateDataToDBSrv(dt, EnumClass.SqlDMLType.Insert, parSqlCmd, parConnection, parTrans)
 
             '2012-08-14 更新關聯資料 ?'
             If Left(LCase(strCtrlAcmKidNum), 3) = LCase("Trl") Then
@@ -452,10 +452,10 @@ Partial Public Class UCActPayTrl
         Try
             ' Unlike Add, the pay keys here are taken from the form as collected. Only acmTrlNo is
             ' forced to 0.
-            Dim dr As DataTable = GetUCDataSource()
+            Dim dt As DataTable = GetUCDataSource()
 
 
-            DAL.ActPayTrl.AutoUpdateDataToDBSrv(dr, EnumClass.SqlDMLType.Update, parSqlCmd, parConnection, parTrans)
+            DAL.ActPayTrl.AutoUpdateDataToDBSrv(dt, EnumClass.SqlDMLType.Update, parSqlCmd, parConnection, parTrans)
 
             '2012-08-14 更新關聯資料 ?'
             If Left(LCase(strCtrlAcmKidNum), 3) = LCase("Trl") Then
