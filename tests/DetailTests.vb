@@ -1,4 +1,4 @@
-''' <summary>The detail control's jobs D1 to D7 and the rules they rest on.</summary>
+''' <summary>The detail control's jobs and the rules they rest on.</summary>
 Public Class DetailTests
     Private Const Money As String = "UCActPayTrlDtl1$ctl_aceMoney"
     Private Const AddRow As String = "UCActPayTrlDtl1$BtnAddRow"
@@ -12,7 +12,7 @@ Public Class DetailTests
     End Function
 
     <Fact>
-    Public Sub D1_ShowsSavedLinesAndFormattedAmount_EmptyGridShowsHeader()
+    Public Sub ShowsSavedLinesAndFormattedAmount_EmptyGridShowsHeader()
         Dim page As New PageClient()
         Assert.Equal(0, page.RowCount())
         Assert.Contains("<th scope=""col"">說明</th>", page.Html)
@@ -23,7 +23,7 @@ Public Class DetailTests
     End Sub
 
     <Fact>
-    Public Sub D2_AddStartsRowAfterHighestAcdNo()
+    Public Sub AddStartsRowAfterHighestAcdNo()
         Dim page As PageClient = New PageClient().Click("BtnAdd")
         Assert.Equal({"1", page.Field("UCActPayTrl1$ctl_AcpTrlNo")}, {page.Field(Row(0, "acdNo")), page.Field(Row(0, "acpTrlNo"))})
         Assert.True(page.Enabled(Money))
@@ -33,7 +33,7 @@ Public Class DetailTests
     End Sub
 
     <Fact>
-    Public Sub D3_AddRowsCopiesLastRowOnlyWhenChecked()
+    Public Sub AddRowsCopiesLastRowOnlyWhenChecked()
         Dim page As PageClient = New PageClient().Click("BtnAdd")
         page.Click(AddRow, Row(0, "acdDesc"), "bus", RowQty, "2", "UCActPayTrlDtl1$CBCopyLastData", "on")
         Assert.Equal({"bus", "3"}, {page.Field(Row(2, "acdDesc")), page.Field(Row(2, "acdNo"))})
@@ -50,7 +50,7 @@ Public Class DetailTests
     End Sub
 
     <Fact>
-    Public Sub D4_SaveInsertsLinesAndExchangeRate_LeavesOutRowsMarkedDelete()
+    Public Sub SaveInsertsLinesAndExchangeRate_LeavesOutRowsMarkedDelete()
         Dim page As PageClient = New PageClient().Click("BtnAdd").Click(AddRow)
         page.Click("BtnSave", Row(0, "acdDesc"), "taxi", Row(0, "acdMoney"), "120", Row(1, "acdDesc"), "bus", Row(1, "Del"), "on", Money, "50")
         Dim dr As DataRow = page.Query(LinesSql).Rows.Cast(Of DataRow).Single()
@@ -66,7 +66,7 @@ Public Class DetailTests
     End Sub
 
     <Fact>
-    Public Sub D5_EditReplacesLinesAndExchangeRate()
+    Public Sub EditReplacesLinesAndExchangeRate()
         Dim page As PageClient = New PageClient().SaveNew().Click("BtnEdit")
         Assert.True(page.Enabled(Row(0, "acdDesc")))
         page.Click("BtnSave", Row(0, "acdDesc"), "train", Money, "99")
@@ -75,14 +75,14 @@ Public Class DetailTests
     End Sub
 
     <Fact>
-    Public Sub D6_DeleteRemovesLinesAndExchangeRate()
+    Public Sub DeleteRemovesLinesAndExchangeRate()
         Dim page As PageClient = New PageClient().SaveNew().Click("BtnDelete")
         Assert.Equal(0, page.Query(LinesSql).Rows.Count + page.Query(RateSql).Rows.Count)
         Assert.Equal(0, page.RowCount())
     End Sub
 
     <Fact>
-    Public Sub D7_CancelLocksAndReloadsLines()
+    Public Sub CancelLocksAndReloadsLines()
         Dim page As PageClient = New PageClient().SaveNew().Click("BtnEdit").Click("BtnCancel", Row(0, "acdDesc"), "unsaved")
         Assert.Equal("taxi", page.Field(Row(0, "acdDesc")))
         Assert.False(page.Enabled(Row(0, "acdDesc")))

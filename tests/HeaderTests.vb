@@ -1,13 +1,13 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>The header control's jobs H1 to H7 and the rules they rest on.</summary>
+''' <summary>The header control's jobs and the rules they rest on.</summary>
 Public Class HeaderTests
     Private Const Memo As String = "UCActPayTrl1$ctl_AcpTrlMemo"
     Private Const HeaderSql As String = "Select * From actPayTrl Where acpPayNoPrv=@prv"
     Private Const LinkSql As String = "Select relPayNo From relActTrlData Where acpPayNoPrv=@prv"
 
     <Fact>
-    Public Sub H1_ShowsSavedHeaderLockedWithUserAlias()
+    Public Sub ShowsSavedHeaderLockedWithUserAlias()
         Dim page As PageClient = New PageClient().SaveNew()
         page.Open()
         Assert.Equal("memo", page.Field(Memo))
@@ -16,7 +16,7 @@ Public Class HeaderTests
     End Sub
 
     <Fact>
-    Public Sub H2_AddClearsFormAndTakesNextAcpTrlNoOfTheYear()
+    Public Sub AddClearsFormAndTakesNextAcpTrlNoOfTheYear()
         Dim page As New PageClient()
         Dim intMax As Integer = CInt(page.Query("Select IsNull(Max(acpTrlNo),0) From actPayTrl Where acmYear=2026").Rows(0)(0))
         page.Click("BtnAdd")
@@ -26,7 +26,7 @@ Public Class HeaderTests
     End Sub
 
     <Fact>
-    Public Sub H3_PickEmployeeFillsEightFields_EmptyReturnChangesNothing()
+    Public Sub PickEmployeeFillsEightFields_EmptyReturnChangesNothing()
         Dim arrNames As String() = {"EmpCode", "EmpName", "DepCode", "DepName", "RankCode", "RankName", "RankLevelCode", "RankLevelName"}
         Dim arrValues As String() = {"E01", "王小明", "D1", "業務部", "R1", "經理", "L1", "一級"}
         Dim page As PageClient = New PageClient().Click("BtnAdd")
@@ -37,7 +37,7 @@ Public Class HeaderTests
     End Sub
 
     <Fact>
-    Public Sub H4_SaveNewInsertsWithPayKeysAndWritesLink()
+    Public Sub SaveNewInsertsWithPayKeysAndWritesLink()
         Dim page As PageClient = New PageClient().SaveNew()
         Dim dr As DataRow = page.Query(HeaderSql).Rows.Cast(Of DataRow).Single()
         Assert.Equal({77, 5, 2, 0, CInt(page.Field("UCActPayTrl1$ctl_AcpTrlNo"))}, {"acpPayNo", "acmNo", "acmNo1", "acmTrlNo", "acpTrlNo"}.Select(Function(c) CInt(dr(c))))
@@ -46,7 +46,7 @@ Public Class HeaderTests
     End Sub
 
     <Fact>
-    Public Sub H5_EditUpdatesRowFromForm()
+    Public Sub EditUpdatesRowFromForm()
         Dim page As PageClient = New PageClient().SaveNew().Click("BtnEdit")
         Assert.True(page.Enabled(Memo))
         page.Click("BtnSave", Memo, "changed")
@@ -56,7 +56,7 @@ Public Class HeaderTests
     End Sub
 
     <Fact>
-    Public Sub H6_DeleteMarksHeaderWithUserAndClearsLink()
+    Public Sub DeleteMarksHeaderWithUserAndClearsLink()
         Dim page As PageClient = New PageClient().SaveNew().Click("BtnDelete")
         Dim dr As DataRow = page.Query(HeaderSql).Rows(0)
         Assert.Equal("demo", dr("acpDelUser"))
@@ -66,7 +66,7 @@ Public Class HeaderTests
     End Sub
 
     <Fact>
-    Public Sub H7_CancelLocksAndReloadsFromDatabase()
+    Public Sub CancelLocksAndReloadsFromDatabase()
         Dim page As PageClient = New PageClient().SaveNew().Click("BtnEdit").Click("BtnCancel", Memo, "unsaved")
         Assert.Equal("memo", page.Field(Memo))
         Assert.False(page.Enabled(Memo))
